@@ -12,25 +12,26 @@ Public Class clsDBUpdate
         If Array.IndexOf(TimeColumns, strTimeColumnName) < 0 Then
             Throw New ArgumentException("Unknown time column: " & strTimeColumnName)
         End If
-        Using connection As SqliteConnection = NewDal.OpenConnection(), command As SqliteCommand = connection.CreateCommand()
-            command.CommandText = String.Format("INSERT INTO Request (Request_Id, Request_Status, {0}) VALUES (@Id, @Status, @Time) " &
-                "ON CONFLICT (Request_Id) DO UPDATE SET Request_Status = excluded.Request_Status, {0} = excluded.{0}", strTimeColumnName)
-            command.Parameters.AddWithValue("@Id", iRequest_Id)
-            command.Parameters.AddWithValue("@Status", iStatus)
-            command.Parameters.AddWithValue("@Time", DateTime.Now.ToString("yyyy-MM-dd HH:mm:ss.fff"))
-            command.ExecuteNonQuery()
-        End Using
+        Execute(String.Format("INSERT INTO Request (Request_Id, Request_Status, {0}) VALUES (@Id, @Status, @Time) " &
+            "ON CONFLICT (Request_Id) DO UPDATE SET Request_Status = excluded.Request_Status, {0} = excluded.{0}", strTimeColumnName),
+            "@Id", iRequest_Id, "@Status", iStatus)
     End Sub
 
     ''' <summary>
     ''' Stores one row per call: type 2 is the request as sent, 1 the response.
     ''' </summary>
     Public Sub SaveRequestResponseXML(ByVal iRequest_Id As Integer, ByVal iType As Integer, ByVal strXml As String)
+        Execute("INSERT INTO RequestResponseXML (Request_Id, XML_Type, XML_Data, Created_Time) VALUES (@Id, @Type, @Xml, @Time)",
+            "@Id", iRequest_Id, "@Type", iType, "@Xml", strXml)
+    End Sub
+
+    ' Runs a statement with its name/value parameter pairs and @Time bound to the current time.
+    Private Shared Sub Execute(ByVal strSql As String, ByVal ParamArray nameValuePairs As Object())
         Using connection As SqliteConnection = NewDal.OpenConnection(), command As SqliteCommand = connection.CreateCommand()
-            command.CommandText = "INSERT INTO RequestResponseXML (Request_Id, XML_Type, XML_Data, Created_Time) VALUES (@Id, @Type, @Xml, @Time)"
-            command.Parameters.AddWithValue("@Id", iRequest_Id)
-            command.Parameters.AddWithValue("@Type", iType)
-            command.Parameters.AddWithValue("@Xml", strXml)
+            command.CommandText = strSql
+            For i As Integer = 0 To nameValuePairs.Length - 1 Step 2
+                command.Parameters.AddWithValue(CStr(nameValuePairs(i)), nameValuePairs(i + 1))
+            Next
             command.Parameters.AddWithValue("@Time", DateTime.Now.ToString("yyyy-MM-dd HH:mm:ss.fff"))
             command.ExecuteNonQuery()
         End Using

@@ -120,11 +120,7 @@ Public Class ClsBraroDorTests
 
     <Fact>
     Public Sub UnmappableReplyGivesTheDatabaseDescription()
-        Dim sample As XmlDocument = LoadSample("order.xml")
-        For Each orderNo As XmlNode In sample.SelectNodes("//OrderNo")
-            orderNo.ParentNode.RemoveChild(orderNo)
-        Next
-        Dim root As XmlElement = Send(51, sample, 7004).DocumentElement
+        Dim root As XmlElement = Send(51, LoadSample("order.xml", "//OrderNo"), 7004).DocumentElement
         Assert.Equal("7004", root.SelectSingleNode("Header/TxnRefNum").InnerText)
         Assert.Equal("F", root.SelectSingleNode("Data/HostStatus").InnerText)
         Assert.Equal("The back office reply could not be transformed", root.SelectSingleNode("Data/ErrorDesc").InnerText)
@@ -132,11 +128,7 @@ Public Class ClsBraroDorTests
 
     <Fact>
     Public Sub SuccessWithoutDataItemsIsNoRecordFound()
-        Dim sample As XmlDocument = LoadSample("order.xml")
-        For Each item As XmlNode In sample.SelectNodes("//DataItem")
-            item.ParentNode.RemoveChild(item)
-        Next
-        Dim data As XmlNode = Send(51, sample, 7005).SelectSingleNode("/*/Data")
+        Dim data As XmlNode = Send(51, LoadSample("order.xml", "//DataItem"), 7005).SelectSingleNode("/*/Data")
         Assert.Equal("S", data("ResStatus").InnerText)
         Assert.Equal("No Record Found", data("ErrorDesc").InnerText)
         Assert.False(data("DataDetail").HasChildNodes)
@@ -168,9 +160,14 @@ Public Class ClsBraroDorTests
         Assert.Equal("F", Send(69, sample, 7007).SelectSingleNode("//DataItem/Status").InnerText)
     End Sub
 
-    Private Shared Function LoadSample(name As String) As XmlDocument
+    Private Shared Function LoadSample(name As String, Optional removedNodes As String = Nothing) As XmlDocument
         Dim sample As New XmlDocument
         sample.Load(IO.Path.Combine(AppContext.BaseDirectory, "samples", name))
+        If removedNodes IsNot Nothing Then
+            For Each node As XmlNode In sample.SelectNodes(removedNodes)
+                node.ParentNode.RemoveChild(node)
+            Next
+        End If
         Return sample
     End Function
 
