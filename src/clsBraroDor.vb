@@ -699,9 +699,9 @@ Public Class clsBraroDor
                         For Each DataItemNode As Xml.XmlElement In nodeDataList
                             Dim DRootDataItemNode As Xml.XmlElement = AddXMLNode(xmlDocForIntegraResponse, DRootDataDetail, "DataItem")
                             ' The fields below are read either inside the current item (modes 57
-                            ' and 60) or from the whole reply. Whole-reply reads take the first
-                            ' match, so with several items each output item repeats the first
-                            ' match's value.
+                            ' and 60, OrderNo and the Status block) or from the whole reply.
+                            ' Whole-reply reads take the first match, so with several items each
+                            ' output item repeats the first match's value.
                             If iInterface_Mode = 53 Then
                                 ' EOD fields come from the first match in the whole reply, so
                                 ' every output item gets the same EODDate, IsEODCompleted and
@@ -748,7 +748,7 @@ Public Class clsBraroDor
                                         AddXMLNode(xmlDocForIntegraResponse, DRootDataItemNode, "DistributedAmount", xmlDocFWResponse.GetElementsByTagName("DistributedAmount").Item(0).InnerText)
                                         AddXMLNode(xmlDocForIntegraResponse, DRootDataItemNode, "TaxAmount", xmlDocFWResponse.GetElementsByTagName("TaxAmount").Item(0).InnerText)
                                     Else
-                                        AddXMLNode(xmlDocForIntegraResponse, DRootDataItemNode, "OrderNo", xmlDocFWResponse.GetElementsByTagName("OrderNo").Item(0).InnerText)
+                                        AddXMLNode(xmlDocForIntegraResponse, DRootDataItemNode, "OrderNo", DataItemNode.GetElementsByTagName("OrderNo").Item(0).InnerText)
                                     End If
                                 End If
                             End If
@@ -765,14 +765,14 @@ Public Class clsBraroDor
                                     AddXMLNode(xmlDocForIntegraResponse, DRootDataItemNode, "SecurityID", DataItemNode.GetElementsByTagName("SecurityID").Item(0).InnerText)
                                 End If
                             Else
-                                ' All four values are the first matches in the whole reply.
-                                ' ReferenceNo, Error_Code and Error_Message must exist whenever
-                                ' any Status does, or the mapping falls to the catch.
+                                ' The presence test covers the whole reply, but the four values
+                                ' are read inside the current item. Once any Status exists, every
+                                ' item needs its own Status, ReferenceNo, Error_Code and Error_Message.
                                 If xmlDocFWResponse.GetElementsByTagName("Status").Count > 0 Then
-                                    AddXMLNode(xmlDocForIntegraResponse, DRootDataItemNode, "Status", xmlDocFWResponse.GetElementsByTagName("Status").Item(0).InnerText)
-                                    AddXMLNode(xmlDocForIntegraResponse, DRootDataItemNode, "ReferenceNo", xmlDocFWResponse.GetElementsByTagName("ReferenceNo").Item(0).InnerText)
-                                    AddXMLNode(xmlDocForIntegraResponse, DRootDataItemNode, "Error_Code", xmlDocFWResponse.GetElementsByTagName("Error_Code").Item(0).InnerText)
-                                    AddXMLNode(xmlDocForIntegraResponse, DRootDataItemNode, "Error_Message", xmlDocFWResponse.GetElementsByTagName("Error_Message").Item(0).InnerText)
+                                    AddXMLNode(xmlDocForIntegraResponse, DRootDataItemNode, "Status", DataItemNode.GetElementsByTagName("Status").Item(0).InnerText)
+                                    AddXMLNode(xmlDocForIntegraResponse, DRootDataItemNode, "ReferenceNo", DataItemNode.GetElementsByTagName("ReferenceNo").Item(0).InnerText)
+                                    AddXMLNode(xmlDocForIntegraResponse, DRootDataItemNode, "Error_Code", DataItemNode.GetElementsByTagName("Error_Code").Item(0).InnerText)
+                                    AddXMLNode(xmlDocForIntegraResponse, DRootDataItemNode, "Error_Message", DataItemNode.GetElementsByTagName("Error_Message").Item(0).InnerText)
                                 End If
                             End If
                         Next

@@ -32,12 +32,12 @@ Public Class ClsBraroDorTests
 
     ' itemFields are copied from each item; replyFields from the first match in the whole reply.
     <Theory>
-    <InlineData(51, "order.xml", "", "OrderNo")>
-    <InlineData(52, "order.xml", "", "OrderNo")>
-    <InlineData(54, "order.xml", "", "OrderNo")>
-    <InlineData(67, "order.xml", "", "OrderNo")>
-    <InlineData(68, "order.xml", "", "OrderNo")>
-    <InlineData(70, "order.xml", "", "OrderNo")>
+    <InlineData(51, "order.xml", "OrderNo", "")>
+    <InlineData(52, "order.xml", "OrderNo", "")>
+    <InlineData(54, "order.xml", "OrderNo", "")>
+    <InlineData(67, "order.xml", "OrderNo", "")>
+    <InlineData(68, "order.xml", "OrderNo", "")>
+    <InlineData(70, "order.xml", "OrderNo", "")>
     <InlineData(53, "eod.xml", "", "EODDate,IsEODCompleted,IsReconCompleted")>
     <InlineData(55, "dividend.xml", "", "ReferenceID")>
     <InlineData(56, "dividend.xml", "", "ReferenceID")>
@@ -73,7 +73,7 @@ Public Class ClsBraroDorTests
             Else
                 Assert.Equal("S", items(i)("Status").InnerText)
                 Assert.Equal("", items(i)("Error_Code").InnerText & items(i)("Error_Message").InnerText)
-                If mode <> 59 Then Assert.Equal((100 + mode) & "-1", items(i)("ReferenceNo").InnerText)
+                If mode <> 59 Then Assert.Equal((100 + mode) & "-" & (i + 1), items(i)("ReferenceNo").InnerText)
             End If
         Next
     End Sub
