@@ -46,8 +46,8 @@ Public Class clsBraroDor
     End Enum
     ''' <summary>
     ''' Values are the interface modes callers pass as iInterface_Mode. FWRespToIntegraRes also
-    ''' tests several of them as bare numbers (53, 55 to 60, 66, 69, 71, 72), so renumbering an
-    ''' entry changes the response mapping as well as the dispatch.
+    ''' tests several of them, so renumbering an entry changes the response mapping as well as the
+    ''' dispatch.
     ''' </summary>
     Public Enum Interface_Name
         OrderConfirmation = 51
@@ -649,7 +649,7 @@ Public Class clsBraroDor
             Dim rootNode As Xml.XmlElement = xmlDocForIntegraResponse.CreateElement(rootElemntName)
             xmlDocForIntegraResponse.AppendChild(rootNode)
             Select Case iInterface_Mode
-                Case 59
+                Case Interface_Name.LedgerExport
                     Dim hdr As Xml.XmlElement = AddXMLNode(xmlDocForIntegraResponse, rootNode, "Header")
                     ' The back-office Header is copied verbatim, so whatever the reply carries
                     ' there reaches the front office unchanged. A reply with no Header throws here
@@ -702,7 +702,7 @@ Public Class clsBraroDor
                             ' and 60, OrderNo and the Status block) or from the whole reply.
                             ' Whole-reply reads take the first match, so with several items each
                             ' output item repeats the first match's value.
-                            If iInterface_Mode = 53 Then
+                            If iInterface_Mode = Interface_Name.EODConfirmation Then
                                 ' EOD fields come from the first match in the whole reply, so
                                 ' every output item gets the same EODDate, IsEODCompleted and
                                 ' IsReconCompleted.
@@ -710,21 +710,21 @@ Public Class clsBraroDor
                                 AddXMLNode(xmlDocForIntegraResponse, DRootDataItemNode, "IsEODCompleted", xmlDocFWResponse.GetElementsByTagName("IsEODCompleted").Item(0).InnerText)
                                 AddXMLNode(xmlDocForIntegraResponse, DRootDataItemNode, "IsReconCompleted", xmlDocFWResponse.GetElementsByTagName("IsReconCompleted").Item(0).InnerText)
                             Else
-                                If iInterface_Mode = 55 Or iInterface_Mode = 56 Then
+                                If iInterface_Mode = Interface_Name.DividendReceivable Or iInterface_Mode = Interface_Name.DividendSettlement Then
                                     ' DividendReceivable and DividendSettlement read ReferenceID
                                     ' from the whole reply, while FundIncome reads it inside each
                                     ' item on the next branch.
                                     AddXMLNode(xmlDocForIntegraResponse, DRootDataItemNode, "ReferenceID", xmlDocFWResponse.GetElementsByTagName("ReferenceID").Item(0).InnerText)
-                                ElseIf iInterface_Mode = 57 Then   'for the FundIncome API the ReferenceID is taken from each data item
+                                ElseIf iInterface_Mode = Interface_Name.FundIncome Then   'for the FundIncome API the ReferenceID is taken from each data item
                                     AddXMLNode(xmlDocForIntegraResponse, DRootDataItemNode, "ReferenceID", DataItemNode.GetElementsByTagName("ReferenceID").Item(0).InnerText)
-                                ElseIf iInterface_Mode = 60 Then
+                                ElseIf iInterface_Mode = Interface_Name.MFDailyDividendAccrual Then
                                     ' Daily accrual reads PlanCode and DividendAmount inside each
                                     ' item, so each output item keeps its own plan's amount.
                                     AddXMLNode(xmlDocForIntegraResponse, DRootDataItemNode, "PlanCode", DataItemNode.GetElementsByTagName("PlanCode").Item(0).InnerText)
                                     AddXMLNode(xmlDocForIntegraResponse, DRootDataItemNode, "DividendAmount", DataItemNode.GetElementsByTagName("DividendAmount").Item(0).InnerText)
-                                ElseIf iInterface_Mode = 66 Then
+                                ElseIf iInterface_Mode = Interface_Name.OthPrdSecurityCreation Then
                                     AddXMLNode(xmlDocForIntegraResponse, DRootDataItemNode, "SchemeName", xmlDocFWResponse.GetElementsByTagName("SchemeName").Item(0).InnerText)
-                                ElseIf iInterface_Mode = 69 Then 'if flow come under ValidateChequeNo API then we add element related to this interface
+                                ElseIf iInterface_Mode = Interface_Name.ValidateChequeNo Then 'if flow come under ValidateChequeNo API then we add element related to this interface
                                     AddXMLNode(xmlDocForIntegraResponse, DRootDataItemNode, "ChequeNo", xmlDocFWResponse.GetElementsByTagName("ChequeNo").Item(0).InnerText)
                                     AddXMLNode(xmlDocForIntegraResponse, DRootDataItemNode, "IsAvailable", xmlDocFWResponse.GetElementsByTagName("IsAvailable").Item(0).InnerText)
                                     ' The comparison is case-sensitive against exactly False:
@@ -735,12 +735,12 @@ Public Class clsBraroDor
                                     Else
                                         AddXMLNode(xmlDocForIntegraResponse, DRootDataItemNode, "Status", "F")
                                     End If
-                                ElseIf iInterface_Mode = 71 Or iInterface_Mode = 72 Then
+                                ElseIf iInterface_Mode = Interface_Name.UITFUnitSettlement Or iInterface_Mode = Interface_Name.UITFCashSettlement Then
 
                                 Else
                                     ' Reached by every mode not handled above. Mode 58 copies six
                                     ' fields from the whole reply; the others copy only OrderNo.
-                                    If iInterface_Mode = 58 Then
+                                    If iInterface_Mode = Interface_Name.WHTDistribution Then
                                         AddXMLNode(xmlDocForIntegraResponse, DRootDataItemNode, "ReferenceID", xmlDocFWResponse.GetElementsByTagName("ReferenceID").Item(0).InnerText)
                                         AddXMLNode(xmlDocForIntegraResponse, DRootDataItemNode, "ProductClass", xmlDocFWResponse.GetElementsByTagName("ProductClass").Item(0).InnerText)
                                         AddXMLNode(xmlDocForIntegraResponse, DRootDataItemNode, "SecurityCode", xmlDocFWResponse.GetElementsByTagName("SecurityCode").Item(0).InnerText)
@@ -755,7 +755,7 @@ Public Class clsBraroDor
                             ' FundIncome never gets the Status block. Instead, when the reply has
                             ' any HostStatus, six more fields are read from inside the current
                             ' item, each of which must exist.
-                            If iInterface_Mode = 57 Then   'if flow come under FundIncome API then we add element related to this interface
+                            If iInterface_Mode = Interface_Name.FundIncome Then   'if flow come under FundIncome API then we add element related to this interface
                                 If xmlDocFWResponse.GetElementsByTagName("HostStatus").Count > 0 Then
                                     AddXMLNode(xmlDocForIntegraResponse, DRootDataItemNode, "ProductClass", DataItemNode.GetElementsByTagName("ProductClass").Item(0).InnerText)
                                     AddXMLNode(xmlDocForIntegraResponse, DRootDataItemNode, "SecurityCode", DataItemNode.GetElementsByTagName("SecurityCode").Item(0).InnerText)

@@ -55,11 +55,11 @@ Public Class ClsBraroDorTests
         Assert.Equal("INT_Response_" & CType(mode, clsBraroDor.Interface_Name).ToString(), root.Name)
         Assert.Equal("S", root.SelectSingleNode("Header/HostStatus").InnerText)
         Assert.Equal(CStr(100 + mode), root.SelectSingleNode("Header/TxnRefNum").InnerText)
-        If mode <> 59 Then
+        If mode <> clsBraroDor.Interface_Name.LedgerExport Then
             Assert.Equal("S", root.SelectSingleNode("Data/ResStatus").InnerText)
             Assert.Equal("", root.SelectSingleNode("Data/ErrorDesc").InnerText)
         End If
-        Dim items As XmlNodeList = root.SelectNodes(If(mode = 59, "DataItem", "Data/DataDetail/DataItem"))
+        Dim items As XmlNodeList = root.SelectNodes(If(mode = clsBraroDor.Interface_Name.LedgerExport, "DataItem", "Data/DataDetail/DataItem"))
         Assert.Equal(sent.Count, items.Count)
         For i As Integer = 0 To items.Count - 1
             For Each field As String In itemFields.Split(","c, StringSplitOptions.RemoveEmptyEntries)
@@ -68,12 +68,12 @@ Public Class ClsBraroDorTests
             For Each field As String In replyFields.Split(","c, StringSplitOptions.RemoveEmptyEntries)
                 Assert.Equal(sent(0)(field).InnerText, items(i)(field).InnerText)
             Next
-            If mode = 57 Then
+            If mode = clsBraroDor.Interface_Name.FundIncome Then
                 Assert.Null(items(i)("Status"))
             Else
                 Assert.Equal("S", items(i)("Status").InnerText)
                 Assert.Equal("", items(i)("Error_Code").InnerText & items(i)("Error_Message").InnerText)
-                If mode <> 59 Then Assert.Equal((100 + mode) & "-" & (i + 1), items(i)("ReferenceNo").InnerText)
+                If mode <> clsBraroDor.Interface_Name.LedgerExport Then Assert.Equal((100 + mode) & "-" & (i + 1), items(i)("ReferenceNo").InnerText)
             End If
         Next
     End Sub
