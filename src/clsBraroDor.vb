@@ -217,7 +217,6 @@ Public Class clsBraroDor
             Dim blnValidInterface As Boolean
 
             Dim xmlDocFWRequest As New XmlDocument
-            Dim xmlDocFWResponse As New XmlDocument
             ' Same Request/Header/DataBlock layout as the four-argument overload, so for the same
             ' input both paths give the same request shape apart from TxnRefNum, TxnDate and
             ' TxnTime.
@@ -308,8 +307,8 @@ Public Class clsBraroDor
     ''' </summary>
     Private Sub CreateRequestHeaderBockXml(ByVal xmlDocFWRequest As XmlDocument, ByVal xmlComeFromIntegra As XmlDocument, ByVal parentNodeHeader As Xml.XmlElement, ByVal iInterface_Mode As Integer)
         Try
-            Dim strChannelId, strChannelUserId, strChannelPwd, strTxnDate, strTxnTime, strTxnRefNum, strServiceId As String
-            Dim strModuleId, strVersionNum, strMachineRef, strNumofBlocks, strHostUserId As String
+            Dim strTxnDate, strTxnTime, strTxnRefNum, strServiceId As String
+            Dim strModuleId, strMachineRef, strNumofBlocks, strHostUserId As String
             strHostUserId = xmlComeFromIntegra.GetElementsByTagName("AppUserId").Item(0).InnerText
             strTxnRefNum = Convert.ToString(iTxnRefNum)
             ' The date is day, month and four-digit year with no separators, and the time is
@@ -629,8 +628,8 @@ Public Class clsBraroDor
         Catch ex As Exception
             ' Passed as a response code to the stored-procedure lookup, so ErrorDesc shows
             ' whatever description the database holds for DefaultError.
-            Dim strErrorCode1 As String = "DefaultError"
-            Return GenerateErrorXml(iInterface_Mode, strErrorCode1, xmlDocFWResponse)
+            strErrorCode = "DefaultError"
+            Return GenerateErrorXml(iInterface_Mode, strErrorCode, xmlDocFWResponse)
         End Try
     End Function
 
@@ -656,12 +655,12 @@ Public Class clsBraroDor
                     ' and ends in the catch.
                     hdr.InnerXml = xmlDocFWResponse.GetElementsByTagName("Header").Item(0).InnerXml
                     'Ledger export will not come with DataHead. so we are manipulating RootNode.
-                    Dim nodeDataList_0 As XmlNodeList = xmlDocFWResponse.GetElementsByTagName("DataItem")
+                    Dim nodeDataList As XmlNodeList = xmlDocFWResponse.GetElementsByTagName("DataItem")
                     ' Each reply DataItem yields one output DataItem. VoucherNumber and
                     ' LedgerAccountCode must exist inside every item, or the mapping falls to the
                     ' catch.
-                    If nodeDataList_0.Count > 0 Then
-                        For Each DataItemNode As Xml.XmlElement In nodeDataList_0
+                    If nodeDataList.Count > 0 Then
+                        For Each DataItemNode As Xml.XmlElement In nodeDataList
                             Dim DRootDataItemNode As Xml.XmlElement = AddXMLNode(xmlDocForIntegraResponse, rootNode, "DataItem")
                             AddXMLNode(xmlDocForIntegraResponse, DRootDataItemNode, "VoucherNumber", DataItemNode.GetElementsByTagName("VoucherNumber").Item(0).InnerText)
                             AddXMLNode(xmlDocForIntegraResponse, DRootDataItemNode, "LedgerAccountCode", DataItemNode.GetElementsByTagName("LedgerAccountCode").Item(0).InnerText)
@@ -1193,7 +1192,6 @@ Public Class clsBraroDor
         'using Drarevan Enquiry Parent node "ofsStandardEnquiry" status attribute  
         If nodeList.Count > 0 Then
             Dim strCode As String = nodeList.Item(0).InnerText
-            Dim refererMark As String = ""
             Select Case strCode
                 Case "1001"
                     strDescription = "Invalid input XML"
